@@ -1,0 +1,148 @@
+Option Strict Off
+Option Explicit On
+
+Imports Intergraph.GeoMedia.PBasic
+Imports Intergraph.GeoMedia.BaseApps.PClient
+Imports Intergraph.GeoMedia.PView
+
+Partial Public Class frmDxfExport
+    Inherits System.Windows.Forms.Form
+
+#Region "Methoden"
+
+    Private Function WrtDXFPoint(ByVal cLinienTyp As String, ByVal cLayer As String, ByVal cX1 As String, _
+                             ByVal cY1 As String, ByVal cFarbe As String) As Boolean
+
+        f.WriteLine("0")
+        f.WriteLine("POINT")
+
+        f.WriteLine("6")
+        f.WriteLine(cLinienTyp)
+
+        f.WriteLine("8")
+        f.WriteLine(cLayer)
+
+        f.WriteLine("10")
+        f.WriteLine(cX1)
+
+        f.WriteLine("20")
+        f.WriteLine(cY1)
+
+        f.WriteLine("62")
+        f.WriteLine(cFarbe)
+
+    End Function
+
+    Private Function WrtDXFCircle(ByVal cLinienTyp As String, ByVal cLayer As String, ByVal cX1 As String, _
+                             ByVal cY1 As String, ByVal cRadius As String, ByVal cFarbe As String) As Boolean
+
+        f.WriteLine("0")
+        f.WriteLine("CIRCLE")
+
+        f.WriteLine("6")
+        f.WriteLine(cLinienTyp)
+
+        f.WriteLine("8")
+        f.WriteLine(cLayer)
+
+        f.WriteLine("10")
+        f.WriteLine(cX1)
+
+        f.WriteLine("20")
+        f.WriteLine(cY1)
+
+        f.WriteLine("40")
+        f.WriteLine(cRadius)
+
+        f.WriteLine("62")
+        f.WriteLine(cFarbe)
+    End Function
+
+    Private Function ManageArc(ByVal cLineStyle As String, ByVal cTable As String, ByVal pktOrigin As Intergraph.GeoMedia.PBasic.point, _
+                               ByVal pktStart As Intergraph.GeoMedia.PBasic.point, ByVal pktEnd As Intergraph.GeoMedia.PBasic.point, ByVal dRadius As Double, ByVal clColor As String) As Boolean
+
+        Dim dWinkel As Double
+
+        dWinkel = GetWinkel(pktStart.X, pktStart.Y, pktOrigin.X, pktOrigin.Y)
+
+    End Function
+
+    Private Function quadrat(ByVal x As Double) As Double
+        quadrat = x * x
+    End Function
+
+    Private Function GetWinkel(ByVal dStartX As Double, ByVal dStartY As Double, ByVal dOrgX As Double, ByVal dOrgY As Double) As Double
+        Dim dX As Double
+        Dim dY As Double
+        Dim dWinkel As Double
+        Dim nQuad As Integer
+        Dim dyx As Integer 'Ist dx > dy? => 0 / Ist dy > dy => 1
+        dX = dStartX - dOrgX
+        dY = dStartY - dOrgY
+        If dX < 0 Then
+            If dY < 0 Then
+                nQuad = 3
+            Else
+                nQuad = 4
+            End If
+        Else
+            If dY < 0 Then
+                nQuad = 2
+            Else
+                nQuad = 1
+            End If
+        End If
+        If dX > dY Then
+            dyx = 0
+            If dY <> 0 Then
+                dWinkel = Math.Asin(dX / dY)
+            Else
+                dWinkel = 0
+            End If
+        Else
+            dyx = 1
+            If dX <> 0 Then
+                dWinkel = Math.Asin(dY / dX)
+            Else
+                dWinkel = 0
+            End If
+        End If
+        lstLE.Items.Clear()
+        lstLE.Items.Add("Winkel: " & Str(dWinkel) & "  Quadrant: " & Str(nQuad) & " Sektor: " & Str(dyx))
+        GetWinkel = dWinkel
+    End Function
+
+    Private Function ReplaceChar(ByVal cText As String, ByVal cLookup As String, ByVal cRep As String) As String
+        Dim nPos As Integer
+        Dim cNewText As String
+        cNewText = cText
+
+        nPos = InStr(cNewText, cLookup, CompareMethod.Text)
+        Do While nPos > 0 And cLookup <> ""
+            cNewText = Mid(cNewText, 1, nPos - 1) & cRep & Mid(cNewText, nPos + cLookup.Length, cNewText.Length - (nPos + cLookup.Length - 1))
+            nPos = InStr(nPos + Len(cRep), cNewText, cLookup, CompareMethod.Text)
+        Loop
+
+        ReplaceChar = cNewText
+    End Function
+
+#End Region
+
+#Region "Event Handling"
+
+    Private Sub cmdGetDXFDatei_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdGetDXFDatei.Click
+        With DlgDXF
+            .FileName = txtDatei.Text
+            .Filter = "DXF (*.dxf)|*.dxf|alle|*.*"
+            .ShowDialog()
+            If .FileName <> "" Then txtDatei.Text = .FileName
+        End With
+    End Sub
+
+    Private Sub ToolTip1_Popup(ByVal sender As Object, ByVal e As System.Windows.Forms.PopupEventArgs) Handles ToolTip1.Popup
+
+    End Sub
+
+#End Region
+
+End Class
