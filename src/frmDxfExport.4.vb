@@ -8,7 +8,6 @@ Imports System.Security.Permissions
 Partial Public Class frmDxfExport
     Inherits System.Windows.Forms.Form
 
-    Private Const CrLf As String = vbNewLine
 
 
 #Region " WRITE DXF TEXT "
