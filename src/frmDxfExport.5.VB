@@ -139,6 +139,25 @@ Partial Public Class frmDxfExport
         End With
     End Sub
 
+    Private Sub cmdExportDxf_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdExportDxf.Click
+        Dim i As Long
+
+        ' A StreamWriter writes UTF-8 without a byte-order mark, so the file starts with group code 0.
+        f = New System.IO.StreamWriter(txtDatei.Text)
+        WrtDXFHeader()
+        ' The selected features are indexed from 1 up to Count.
+        For i = 1 To gobjGeoApp.Document.SelectSet.Count
+            ExportObject(gobjGeoApp.Document.SelectSet.Item(i).Geometry, gobjGeoApp.Document.SelectSet.Item(i).Recordset)
+        Next i
+        WrtDXFEnd()
+        f.Close()
+        lstLE.Items.Add("DXF-Datei erstellt: " & txtDatei.Text)
+
+        If cbViewer.Checked Then
+            System.Diagnostics.Process.Start(txtViewer.Text, """" & txtDatei.Text & """")
+        End If
+    End Sub
+
     Private Sub ToolTip1_Popup(ByVal sender As Object, ByVal e As System.Windows.Forms.PopupEventArgs) Handles ToolTip1.Popup
 
     End Sub
