@@ -33,7 +33,7 @@ Partial Public Class frmDxfExport
             ' the line.
             PfeilZeichnen = cbFliessPfeil.Checked
             If PfeilZeichnen Then
-                If cbHaltungspfeil.Checked Then PfeilZeichnen = GetTablename(UCase(rs.GFields.Item(1).SourceTable) = "HALTUNG")
+                If cbHaltungspfeil.Checked Then PfeilZeichnen = GetTablename(UCase(rs.GFields.Item(1).SourceTable)) = "HALTUNG"
                 If PfeilZeichnen Then
                     FliessPfeil(obj.Start.x, obj.Start.Y, obj.End.x, obj.End.Y)
                 End If
@@ -127,11 +127,9 @@ Partial Public Class frmDxfExport
                 If obj.Item(j).Type = "ArcGeometry" Then
                     Dim Rad As Double
                     ViewLayerName = "Collection Kreis " & rs.GFields.Item(1).SourceTable
-                    ' The radius is taken as the absolute X distance between the centre and the
-                    ' start point. Example: origin x 100 and start x 97 give -3, which becomes 3.
+                    ' The radius is the distance between the centre and the start point.
                     ' A full circle is written, not an arc.
-                    Rad = obj.Item(j).Origin.x - obj.Item(j).Start.x
-                    If Rad < 0 Then Rad = -Rad
+                    Rad = Math.Sqrt(quadrat(obj.Item(j).Origin.x - obj.Item(j).Start.x) + quadrat(obj.Item(j).Origin.Y - obj.Item(j).Start.Y))
                     WrtDXFCircle("CONTINUOUS", _
                                  ViewLayerName, _
                                  Str(obj.Item(j).Origin.x), _

@@ -62,9 +62,39 @@ Partial Public Class frmDxfExport
                                ByVal pktStart As Intergraph.GeoMedia.PBasic.point, ByVal pktEnd As Intergraph.GeoMedia.PBasic.point, ByVal dRadius As Double, ByVal clColor As String) As Boolean
 
         Dim dWinkel As Double
+        Dim dEndWinkel As Double
 
         dWinkel = GetWinkel(pktStart.X, pktStart.Y, pktOrigin.X, pktOrigin.Y)
+        dEndWinkel = GetWinkel(pktEnd.X, pktEnd.Y, pktOrigin.X, pktOrigin.Y)
+        ' The caller passes no radius, so it is the distance from the origin to the start point.
+        dRadius = Math.Sqrt(quadrat(pktStart.X - pktOrigin.X) + quadrat(pktStart.Y - pktOrigin.Y))
 
+        f.WriteLine("0")
+        f.WriteLine("ARC")
+
+        f.WriteLine("6")
+        f.WriteLine(cLineStyle)
+
+        f.WriteLine("8")
+        f.WriteLine(cTable)
+
+        f.WriteLine("10")
+        f.WriteLine(Str(pktOrigin.X))
+
+        f.WriteLine("20")
+        f.WriteLine(Str(pktOrigin.Y))
+
+        f.WriteLine("40")
+        f.WriteLine(Str(dRadius))
+
+        f.WriteLine("50")
+        f.WriteLine(Str(dWinkel))
+
+        f.WriteLine("51")
+        f.WriteLine(Str(dEndWinkel))
+
+        f.WriteLine("62")
+        f.WriteLine(clColor)
     End Function
 
     Private Function quadrat(ByVal x As Double) As Double
@@ -75,40 +105,12 @@ Partial Public Class frmDxfExport
         Dim dX As Double
         Dim dY As Double
         Dim dWinkel As Double
-        Dim nQuad As Integer
-        Dim dyx As Integer 'Ist dx > dy? => 0 / Ist dy > dy => 1
         dX = dStartX - dOrgX
         dY = dStartY - dOrgY
-        If dX < 0 Then
-            If dY < 0 Then
-                nQuad = 3
-            Else
-                nQuad = 4
-            End If
-        Else
-            If dY < 0 Then
-                nQuad = 2
-            Else
-                nQuad = 1
-            End If
-        End If
-        If dX > dY Then
-            dyx = 0
-            If dY <> 0 Then
-                dWinkel = Math.Asin(dX / dY)
-            Else
-                dWinkel = 0
-            End If
-        Else
-            dyx = 1
-            If dX <> 0 Then
-                dWinkel = Math.Asin(dY / dX)
-            Else
-                dWinkel = 0
-            End If
-        End If
-        lstLE.Items.Clear()
-        lstLE.Items.Add("Winkel: " & Str(dWinkel) & "  Quadrant: " & Str(nQuad) & " Sektor: " & Str(dyx))
+        ' The direction of the point seen from the origin, in degrees counter-clockwise from the
+        ' x axis, from 0 up to 360, as DXF takes the angles of an arc.
+        dWinkel = Math.Atan2(dY, dX) * 180 / Math.PI
+        If dWinkel < 0 Then dWinkel = dWinkel + 360
         GetWinkel = dWinkel
     End Function
 

@@ -176,6 +176,7 @@ Public Class DxfExportTests
     Public Sub ExportDrawsArrowsOnlyWhenAskedAndWithNurHaltungenOnlyForHaltungen()
         Dim aFeatures() As GeoMedia.SelectedFeature = {
             Feature(New LineGeometry(New point(0, 0), New point(10, 0)), "HALTUNG"),
+            Feature(New LineGeometry(New point(0, 10), New point(10, 10)), "ABW.HALTUNG"),
             Feature(New LineGeometry(New point(0, 20), New point(10, 20)), "KANAL"),
             Feature(New PolylineGeometry(New point(0, 30), New point(10, 30), New point(10, 40)), "haltung"),
             Feature(New PolylineGeometry(New point(0, 50), New point(10, 50)), "KANAL")}
@@ -183,11 +184,26 @@ Public Class DxfExportTests
         Dim Tips = Function(colRecords As List(Of Dictionary(Of String, String))) colRecords.Where(Function(r) r("0") = "LINE" AndAlso r("8") = "Pfeil").Select(Function(r) r("10") & " " & r("20")).Distinct().ToArray()
 
         Assert.Empty(Tips(Export(Nothing, aFeatures)))
-        Assert.Equal({"5 0", "5 20", "5 30", "10 35", "5 50"}, Tips(Export(Sub(frm) Check(frm, "cbFliessPfeil"), aFeatures)))
-        Assert.Equal({"5 0", "5 30", "10 35"}, Tips(Export(Sub(frm)
+        Assert.Equal({"5 0", "5 10", "5 20", "5 30", "10 35", "5 50"}, Tips(Export(Sub(frm) Check(frm, "cbFliessPfeil"), aFeatures)))
+        Assert.Equal({"5 0", "5 10", "5 30", "10 35"}, Tips(Export(Sub(frm)
                                                                  Check(frm, "cbFliessPfeil")
                                                                  Check(frm, "cbHaltungspfeil")
                                                              End Sub, aFeatures)))
+    End Sub
+
+    <Fact>
+    Public Sub ExportWritesCompositeArcsAsArcsAndCollectionArcsAsCircles()
+        Dim colRecords = Export(Nothing,
+            Feature(New CompositePolygonGeometry(New LineGeometry(New point(96, 97), New point(103, 104)), New ArcGeometry(New point(100, 100), New point(103, 104), New point(96, 97))), "BECKEN"),
+            Feature(New GeometryCollection(New ArcGeometry(New point(40, 0), New point(40, 3), New point(40, 3))), "BAUWERK"))
+
+        Dim objArc = colRecords.Single(Function(r) r("0") = "ARC")
+        Assert.Equal({"Composite Kreis BECKEN", "100", "100", "5"}, {objArc("8"), objArc("10"), objArc("20"), objArc("40")})
+        Assert.Equal(53.1301, Val(objArc("50")), 4)
+        Assert.Equal(216.8699, Val(objArc("51")), 4)
+        Dim objCircle = colRecords.Single(Function(r) r("0") = "CIRCLE")
+        Assert.Equal({"Collection Kreis BAUWERK", "40", "0", "3"}, {objCircle("8"), objCircle("10"), objCircle("20"), objCircle("40")})
+        Assert.Equal({"DXF-Datei erstellt: " & mcDatei}, mcolReport)
     End Sub
 
     <Fact>
