@@ -19,14 +19,12 @@ Namespace Intergraph.GeoMedia.GDO
     End Class
 
     ''' <summary>
-    ''' The recordset of a feature's table. Its fields are indexed from 0: the key field, then the
-    ''' geometry field, both of that table.
+    ''' The recordset of a feature's table, with one field of that table.
     ''' </summary>
     Public Class GRecordset
-        Public ReadOnly GFields As New List(Of GField)
+        Public ReadOnly GFields As New Collection
 
         Public Sub New(ByVal cSourceTable As String)
-            GFields.Add(New GField With {.SourceTable = cSourceTable})
             GFields.Add(New GField With {.SourceTable = cSourceTable})
         End Sub
     End Class
