@@ -229,7 +229,7 @@ Partial Public Class frmDxfExport
                                        Str(obj.Item(j).Start.x), Str(obj.Item(j).Start.Y), Str(obj.Item(j).Start.Z), _
                                        Str(obj.Item(j).End.x), Str(obj.Item(j).End.Y), Str(obj.Item(j).End.Z), "9")
                         Else
-                            If obj.Type = "BoundaryGeometry" Then
+                            If obj.Item(j).Type = "BoundaryGeometry" Then
                                 ViewLayerName = "Composite Boundary " & rs.GFields.Item(1).SourceTable
                                 lstLE.Items.Add("2) boundary: " & ViewLayerName)
                                 WrtDXFPolyLine(1, "CONTINUOUS", ViewLayerName, "", "", "", "1")
@@ -243,11 +243,11 @@ Partial Public Class frmDxfExport
                                 WrtDXFPolyLine(3, "CONTINUOUS", ViewLayerName, "", "", "", "1")
 
                             Else
-                                If obj.Type = "TextPointGeometry" Then
+                                If obj.Item(j).Type = "TextPointGeometry" Then
                                     ViewLayerName = "Text_" & rs.GFields.Item(1).SourceTable
-                                    ExportText(ViewLayerName, obj.Text, _
-                                               obj.Origin.x, obj.Origin.Y, obj.Rotation, _
-                                               obj.Alignment, _
+                                    ExportText(ViewLayerName, obj.Item(j).Text, _
+                                               obj.Item(j).Origin.x, obj.Item(j).Origin.Y, obj.Item(j).Rotation, _
+                                               obj.Item(j).Alignment, _
                                                Convert.ToDouble(udTextversatz.Value))
                                 Else
                                     lstLE.Items.Add("not Supported in Collection: " & obj.Item(j).Type)

@@ -127,7 +127,8 @@ Public Class DxfExportTests
             Feature(New PointGeometry(New point(5, 25)), "SCHACHT"),
             Feature(New OrientedPointGeometry(New point(15, 25)), "SCHIEBER"),
             Feature(New GeometryCollection(New LineGeometry(New point(40, 0), New point(45, 0)), New PolygonGeometry(New point(40, 5), New point(45, 5), New point(45, 9), New point(40, 5))), "BAUWERK"),
-            Feature(New CompositePolygonGeometry(New PolylineGeometry(New point(50, 0), New point(60, 0), New point(60, 5)), New LineGeometry(New point(60, 5), New point(50, 0))), "BECKEN"))
+            Feature(New CompositePolygonGeometry(New PolylineGeometry(New point(50, 0), New point(60, 0), New point(60, 5)), New LineGeometry(New point(60, 5), New point(50, 0)),
+                                                  New BoundaryGeometry(New PolygonGeometry(New point(52, 1), New point(55, 1), New point(55, 3))), New TextPointGeometry(New point(53, 2), "Becken 1", 0, 1)), "BECKEN"))
 
         Assert.Equal(AscW("0"c), IO.File.ReadAllBytes(mcDatei)(0))
         Assert.Equal("SECTION ENTITIES", colRecords.First()("0") & " " & colRecords.First()("2"))
@@ -135,15 +136,18 @@ Public Class DxfExportTests
         Assert.Equal({"LINE Linie_HALTUNG", "POLYLINE Polylinie_LEITUNG", "POLYLINE Polygon_GEBAEUDE", "POLYLINE Boundary_FLURSTUECK",
                       "TEXT Text_BESCHRIFTUNG", "POINT Punkt_SCHACHT", "POINT oPunkt_SCHIEBER",
                       "LINE Collection Linie BAUWERK", "POLYLINE Collection Polygon BAUWERK",
-                      "POLYLINE Composite Polyline BECKEN", "LINE Composite Linie BECKEN"}, Entities(colRecords))
+                      "POLYLINE Composite Polyline BECKEN", "LINE Composite Linie BECKEN", "POLYLINE Composite Boundary BECKEN", "TEXT Text_BECKEN"}, Entities(colRecords))
         Dim objLine = colRecords(1)
         Assert.Equal("0 0 10 0", objLine("10") & " " & objLine("20") & " " & objLine("11") & " " & objLine("21"))
         Assert.Equal({"0 5", "10 5.5", "20 5"}, Vertices(colRecords, "Polylinie_LEITUNG"))
         Assert.Equal({"0 10", "10 10", "10 20", "0 10"}, Vertices(colRecords, "Polygon_GEBAEUDE"))
         Assert.Equal({"20 10", "30 10", "30 20"}, Vertices(colRecords, "Boundary_FLURSTUECK"))
+        Assert.Equal({"52 1", "55 1", "55 3"}, Vertices(colRecords, "Composite Boundary BECKEN"))
         Dim objText = colRecords.First(Function(r) r("0") = "TEXT")
         Assert.Equal("Schacht 1 1 2", objText("1") & " " & objText("10") & " " & objText("20"))
-        Assert.Equal({"DXF-Datei erstellt: " & mcDatei}, mcolReport)
+        objText = colRecords.Last(Function(r) r("0") = "TEXT")
+        Assert.Equal("Becken 1 53 2", objText("1") & " " & objText("10") & " " & objText("20"))
+        Assert.Equal({"2) boundary: Composite Boundary BECKEN", "DXF-Datei erstellt: " & mcDatei}, mcolReport)
     End Sub
 
     <Fact>
