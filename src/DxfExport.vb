@@ -95,15 +95,12 @@ Public Class DxfExport
 
     'Called at termination of GeoMedia application
     Sub Terminate()
-        Dim Result As Boolean
-        Result = gobjGeoApp IsNot Nothing
-        If (Result) Then
+        If gobjGeoApp IsNot Nothing Then
             ' ReleaseComObject throws on Nothing, so each reference is released only when
             ' Initialize has set it.
             Marshal.ReleaseComObject(gobjGeoApp)
         End If
-        Result = mobjGeoViewListeners IsNot Nothing
-        If (Result) Then
+        If mobjGeoViewListeners IsNot Nothing Then
             Marshal.ReleaseComObject(mobjGeoViewListeners)
         End If
 

@@ -20,8 +20,6 @@ Partial Public Class frmDxfExport
         Dim j, anz, i As Long
         Dim PfeilZeichnen As Boolean
 
-        Dim ExportObjectReturn As Boolean = True
-
         If obj.Type = "LineGeometry" Then
             ' Object is a Line
             ViewLayerName = "Linie_" & rs.GFields.Item(1).SourceTable
@@ -93,7 +91,7 @@ Partial Public Class frmDxfExport
             ' The offset from udTextversatz is passed as a Double next to the text's origin,
             ' rotation and alignment.
             ExportText(ViewLayerName, obj.Text, obj.Origin.x, obj.Origin.Y, obj.Rotation, obj.Alignment, _
-                       Convert.ToDouble(udTextversatz.Value))
+                       udTextversatz.Value)
 
         ElseIf obj.Type = "PointGeometry" Then
             ' Object is a Point
@@ -248,7 +246,7 @@ Partial Public Class frmDxfExport
                                     ExportText(ViewLayerName, obj.Item(j).Text, _
                                                obj.Item(j).Origin.x, obj.Item(j).Origin.Y, obj.Item(j).Rotation, _
                                                obj.Item(j).Alignment, _
-                                               Convert.ToDouble(udTextversatz.Value))
+                                               udTextversatz.Value)
                                 Else
                                     lstLE.Items.Add("not Supported in Collection: " & obj.Item(j).Type)
                                 End If
@@ -262,7 +260,7 @@ Partial Public Class frmDxfExport
             lstLE.Items.Add("not Supported: " & obj.Type)
         End If
 
-        Return ExportObjectReturn
+        Return True
 
     End Function
 

@@ -229,7 +229,7 @@ Partial Public Class frmDxfExport
 
     Private Const Cr As Char = vbCr
     Private Const Lf As Char = vbLf
-    Private Const CrLf As String = vbCrLf & ""
+    Private Const CrLf As String = vbCrLf
     Private Const Exchg As Char = Chr(3)
 
     Private Sub frmDxfExport_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
