@@ -26,7 +26,7 @@ Partial Public Class frmDxfExport
             ' Str always uses a period as the decimal separator, whatever the current culture, so
             ' coordinates stay readable as DXF numbers on a German locale.
             WrtDXFLine("CONTINUOUS", ViewLayerName, Str(obj.Start.x), Str(obj.Start.Y), Str(obj.Start.Z), _
-                                                    Str(obj.End.x), Str(obj.End.Y), Str(obj.End.Z), "9")
+                                                    Str(obj.End.x), Str(obj.End.Y), Str(obj.End.Z), clWeiss)
             ' The arrow runs from Start to End, so its direction follows the digitizing order of
             ' the line.
             PfeilZeichnen = cbFliessPfeil.Checked
@@ -43,13 +43,13 @@ Partial Public Class frmDxfExport
             ' Every polyline is written as one call with 1, one call with 2 per vertex, then one
             ' call with 3. Vertices must fall between the 1 and the 3 calls to belong to this
             ' polyline.
-            WrtDXFPolyLine(1, "CONTINUOUS", ViewLayerName, "", "", "", "2")
+            WrtDXFPolyLine(1, "CONTINUOUS", ViewLayerName, "", "", "", clGelb)
             ' GeoMedia point collections are indexed from 1 up to Count.
             For i = 1 To obj.Points.Count
                 WrtDXFPolyLine(2, "CONTINUOUS", ViewLayerName, _
-                               Str(obj.Points(i).x), Str(obj.Points(i).Y), Str(obj.Points(i).Z), "2")
+                               Str(obj.Points(i).x), Str(obj.Points(i).Y), Str(obj.Points(i).Z), clGelb)
             Next i
-            WrtDXFPolyLine(3, "CONTINUOUS", ViewLayerName, "", "", "", "2")
+            WrtDXFPolyLine(3, "CONTINUOUS", ViewLayerName, "", "", "", clGelb)
             PfeilZeichnen = cbFliessPfeil.Checked
             If PfeilZeichnen Then
                 ' With cbHaltungspfeil checked, arrows are limited to features whose source table
@@ -68,10 +68,10 @@ Partial Public Class frmDxfExport
         ElseIf obj.Type = "PolygonGeometry" Then
             ' Object is a Polygon
             ViewLayerName = "Polygon_" & rs.GFields.Item(1).SourceTable
-            WrtDXFPolyLine(1, "CONTINUOUS", ViewLayerName, "", "", "", "1")
+            WrtDXFPolyLine(1, "CONTINUOUS", ViewLayerName, "", "", "", clRot)
             For i = 1 To obj.Points.Count
                 WrtDXFPolyLine(2, "CONTINUOUS", ViewLayerName, _
-                               Str(obj.Points(i).x), Str(obj.Points(i).Y), Str(obj.Points(i).Z), "1")
+                               Str(obj.Points(i).x), Str(obj.Points(i).Y), Str(obj.Points(i).Z), clRot)
             Next i
 
             ' If the ring is not closed in X or Y, the first point is repeated as the last vertex.
@@ -80,10 +80,10 @@ Partial Public Class frmDxfExport
             If obj.Points(1).x <> obj.Points(obj.Points.Count).x Or _
                obj.Points(1).Y <> obj.Points(obj.Points.Count).Y Then
                 WrtDXFPolyLine(2, "CONTINUOUS", ViewLayerName, _
-                               Str(obj.Points(1).x), Str(obj.Points(1).Y), Str(obj.Points(1).Z), "1")
+                               Str(obj.Points(1).x), Str(obj.Points(1).Y), Str(obj.Points(1).Z), clRot)
                 lstLE.Items.Add("Info: Polygon erster/letzter Punkt ungleich -> ersten Punkt angefügt.")
             End If
-            WrtDXFPolyLine(3, "CONTINUOUS", ViewLayerName, "", "", "", "1")
+            WrtDXFPolyLine(3, "CONTINUOUS", ViewLayerName, "", "", "", clRot)
 
         ElseIf obj.Type = "TextPointGeometry" Then
             ' Object is a Text
@@ -98,26 +98,26 @@ Partial Public Class frmDxfExport
             ViewLayerName = "Punkt_" & rs.GFields.Item(1).SourceTable
             ' Only X and Y are written for points. For oriented points the orientation is not
             ' exported.
-            WrtDXFPoint("CONTINUOUS", ViewLayerName, Str(obj.Origin.x), Str(obj.Origin.Y), "6")
+            WrtDXFPoint("CONTINUOUS", ViewLayerName, Str(obj.Origin.x), Str(obj.Origin.Y), clMagenta)
 
         ElseIf obj.Type = "OrientedPointGeometry" Then
             ' Object is an oriented Point
             ViewLayerName = "oPunkt_" & rs.GFields.Item(1).SourceTable
-            WrtDXFPoint("CONTINUOUS", ViewLayerName, Str(obj.Origin.x), Str(obj.Origin.Y), "3")
+            WrtDXFPoint("CONTINUOUS", ViewLayerName, Str(obj.Origin.x), Str(obj.Origin.Y), clHellGruen)
 
         ElseIf obj.Type = "BoundaryGeometry" Then
             ' Object is a Boundary
             ViewLayerName = "Boundary_" & rs.GFields.Item(1).SourceTable
-            WrtDXFPolyLine(1, "CONTINUOUS", ViewLayerName, "", "", "", "1")
+            WrtDXFPolyLine(1, "CONTINUOUS", ViewLayerName, "", "", "", clRot)
             ' Only the exterior ring is written, so interior rings are not exported. Unlike
             ' polygons, no closing vertex is added here.
             For i = 1 To obj.Exterior.Points.Count
                 WrtDXFPolyLine(2, "CONTINUOUS", ViewLayerName, _
                                Str(obj.Exterior.Points(i).x), _
                                Str(obj.Exterior.Points(i).Y), _
-                               Str(obj.Exterior.Points(i).Z), "1")
+                               Str(obj.Exterior.Points(i).Z), clRot)
             Next i
-            WrtDXFPolyLine(3, "CONTINUOUS", ViewLayerName, "", "", "", "1")
+            WrtDXFPolyLine(3, "CONTINUOUS", ViewLayerName, "", "", "", clRot)
 
         ElseIf obj.Type = "GeometryCollection" Then
             ' Object is a GeometryCollection
@@ -132,29 +132,29 @@ Partial Public Class frmDxfExport
                                  ViewLayerName, _
                                  Str(obj.Item(j).Origin.x), _
                                  Str(obj.Item(j).Origin.Y), _
-                                 Str(Rad), "7")
+                                 Str(Rad), clSchwarz)
                 Else
                     If obj.Item(j).Type = "PolylineGeometry" Then
                         ViewLayerName = "Collection Polyline " & rs.GFields.Item(1).SourceTable
-                        WrtDXFPolyLine(1, "CONTINUOUS", ViewLayerName, "", "", "", "2")
+                        WrtDXFPolyLine(1, "CONTINUOUS", ViewLayerName, "", "", "", clGelb)
                         anz = obj.Item(j).Points.Count
                         For i = 1 To anz
                             WrtDXFPolyLine(2, "CONTINUOUS", ViewLayerName, _
                                            Str(obj.Item(j).Points(i).x), _
                                            Str(obj.Item(j).Points(i).Y), _
-                                           Str(obj.Item(j).Points(i).Z), "2")
+                                           Str(obj.Item(j).Points(i).Z), clGelb)
                         Next i
-                        WrtDXFPolyLine(3, "CONTINUOUS", ViewLayerName, "", "", "", "2")
+                        WrtDXFPolyLine(3, "CONTINUOUS", ViewLayerName, "", "", "", clGelb)
                     Else
                         If obj.Item(j).Type = "PolygonGeometry" Then
                             ViewLayerName = "Collection Polygon " & rs.GFields.Item(1).SourceTable
-                            WrtDXFPolyLine(1, "CONTINUOUS", ViewLayerName, "", "", "", "1")
+                            WrtDXFPolyLine(1, "CONTINUOUS", ViewLayerName, "", "", "", clRot)
                             anz = obj.Item(j).Points.Count
                             For i = 1 To anz
                                 WrtDXFPolyLine(2, "CONTINUOUS", ViewLayerName, _
                                                Str(obj.Item(j).Points(i).x), _
                                                Str(obj.Item(j).Points(i).Y), _
-                                               Str(obj.Item(j).Points(i).Z), "1")
+                                               Str(obj.Item(j).Points(i).Z), clRot)
                             Next i
                             ' The same closing rule as for single polygons applies: the first
                             ' point is repeated when the X or Y of the first and last points
@@ -164,29 +164,29 @@ Partial Public Class frmDxfExport
                                 WrtDXFPolyLine(2, "CONTINUOUS", ViewLayerName, _
                                                Str(obj.Item(j).Points(1).x), _
                                                Str(obj.Item(j).Points(1).Y), _
-                                               Str(obj.Item(j).Points(1).Z), "1")
+                                               Str(obj.Item(j).Points(1).Z), clRot)
                                 lstLE.Items.Add("Info: Polygon erster/letzter Punkt ungleich -> ersten Punkt angefügt.")
                             End If
-                            WrtDXFPolyLine(3, "CONTINUOUS", ViewLayerName, "", "", "", "1")
+                            WrtDXFPolyLine(3, "CONTINUOUS", ViewLayerName, "", "", "", clRot)
                         Else
                             If obj.Item(j).Type = "LineGeometry" Then
                                 ViewLayerName = "Collection Linie " & rs.GFields.Item(1).SourceTable
                                 WrtDXFLine("CONTINUOUS", ViewLayerName, _
                                            Str(obj.Item(j).Start.x), Str(obj.Item(j).Start.Y), Str(obj.Item(j).Start.Z), _
-                                           Str(obj.Item(j).End.x), Str(obj.Item(j).End.Y), Str(obj.Item(j).End.Z), "9")
+                                           Str(obj.Item(j).End.x), Str(obj.Item(j).End.Y), Str(obj.Item(j).End.Z), clWeiss)
                             Else
                                 If obj.Item(j).Type = "BoundaryGeometry" Then
                                     ViewLayerName = "Collection Boundary " & rs.GFields.Item(1).SourceTable
                                     lstLE.Items.Add("2) boundary: " & ViewLayerName)
-                                    WrtDXFPolyLine(1, "CONTINUOUS", ViewLayerName, "", "", "", "1")
+                                    WrtDXFPolyLine(1, "CONTINUOUS", ViewLayerName, "", "", "", clRot)
                                     anz = obj.Item(j).Exterior.Points.Count
                                     For i = 1 To anz
                                         WrtDXFPolyLine(2, "CONTINUOUS", ViewLayerName, _
                                                        Str(obj.Item(j).Exterior.Points(i).x), _
                                                        Str(obj.Item(j).Exterior.Points(i).Y), _
-                                                       Str(obj.Item(j).Exterior.Points(i).Z), "1")
+                                                       Str(obj.Item(j).Exterior.Points(i).Z), clRot)
                                     Next i
-                                    WrtDXFPolyLine(3, "CONTINUOUS", ViewLayerName, "", "", "", "1")
+                                    WrtDXFPolyLine(3, "CONTINUOUS", ViewLayerName, "", "", "", clRot)
 
                                 Else
                                     ' Unsupported members are logged and skipped, and the
@@ -207,38 +207,38 @@ Partial Public Class frmDxfExport
                     ViewLayerName = "Composite Kreis " & rs.GFields.Item(1).SourceTable
                     ' Composite arcs go through ManageArc with both start and end points, unlike
                     ' collection arcs, which become full circles.
-                    ManageArc("CONTINUOUS", ViewLayerName, obj.Item(j).Origin, obj.Item(j).Start, obj.Item(j).End, Rad, "7")
+                    ManageArc("CONTINUOUS", ViewLayerName, obj.Item(j).Origin, obj.Item(j).Start, obj.Item(j).End, Rad, clSchwarz)
                 Else
                     If obj.Item(j).Type = "PolylineGeometry" Then
                         ViewLayerName = "Composite Polyline " & rs.GFields.Item(1).SourceTable
-                        WrtDXFPolyLine(1, "CONTINUOUS", ViewLayerName, "", "", "", "2")
+                        WrtDXFPolyLine(1, "CONTINUOUS", ViewLayerName, "", "", "", clGelb)
                         anz = obj.Item(j).Points.Count
                         For i = 1 To anz
                             WrtDXFPolyLine(2, "CONTINUOUS", ViewLayerName, _
                                            Str(obj.Item(j).Points(i).x), _
                                            Str(obj.Item(j).Points(i).Y), _
-                                           Str(obj.Item(j).Points(i).Z), "2")
+                                           Str(obj.Item(j).Points(i).Z), clGelb)
                         Next i
-                        WrtDXFPolyLine(3, "CONTINUOUS", ViewLayerName, "", "", "", "2")
+                        WrtDXFPolyLine(3, "CONTINUOUS", ViewLayerName, "", "", "", clGelb)
                     Else
                         If obj.Item(j).Type = "LineGeometry" Then
                             ViewLayerName = "Composite Linie " & rs.GFields.Item(1).SourceTable
                             WrtDXFLine("CONTINUOUS", ViewLayerName, _
                                        Str(obj.Item(j).Start.x), Str(obj.Item(j).Start.Y), Str(obj.Item(j).Start.Z), _
-                                       Str(obj.Item(j).End.x), Str(obj.Item(j).End.Y), Str(obj.Item(j).End.Z), "9")
+                                       Str(obj.Item(j).End.x), Str(obj.Item(j).End.Y), Str(obj.Item(j).End.Z), clWeiss)
                         Else
                             If obj.Item(j).Type = "BoundaryGeometry" Then
                                 ViewLayerName = "Composite Boundary " & rs.GFields.Item(1).SourceTable
                                 lstLE.Items.Add("2) boundary: " & ViewLayerName)
-                                WrtDXFPolyLine(1, "CONTINUOUS", ViewLayerName, "", "", "", "1")
+                                WrtDXFPolyLine(1, "CONTINUOUS", ViewLayerName, "", "", "", clRot)
                                 anz = obj.Item(j).Exterior.Points.Count
                                 For i = 1 To anz
                                     WrtDXFPolyLine(2, "CONTINUOUS", ViewLayerName, _
                                                    Str(obj.Item(j).Exterior.Points(i).x), _
                                                    Str(obj.Item(j).Exterior.Points(i).Y), _
-                                                   Str(obj.Item(j).Exterior.Points(i).Z), "1")
+                                                   Str(obj.Item(j).Exterior.Points(i).Z), clRot)
                                 Next i
-                                WrtDXFPolyLine(3, "CONTINUOUS", ViewLayerName, "", "", "", "1")
+                                WrtDXFPolyLine(3, "CONTINUOUS", ViewLayerName, "", "", "", clRot)
 
                             Else
                                 If obj.Item(j).Type = "TextPointGeometry" Then

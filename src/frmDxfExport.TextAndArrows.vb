@@ -177,8 +177,8 @@ Partial Public Class frmDxfExport
             dTop6 = ((yv) * 0.25 * 1)
 
 
-            WrtDXFLine("CONTINUOUS", "Pfeil", Str(xdreieck1), Str(ydreieck1), Str(0), Str(yv + dTop2), Str(xv + dTop5), Str(0), "9")
-            WrtDXFLine("CONTINUOUS", "Pfeil", Str(xdreieck1), Str(ydreieck1), Str(0), Str(-yv + dTop2), Str(-xv + dTop5), Str(0), "9")
+            WrtDXFLine("CONTINUOUS", "Pfeil", Str(xdreieck1), Str(ydreieck1), Str(0), Str(yv + dTop2), Str(xv + dTop5), Str(0), clWeiss)
+            WrtDXFLine("CONTINUOUS", "Pfeil", Str(xdreieck1), Str(ydreieck1), Str(0), Str(-yv + dTop2), Str(-xv + dTop5), Str(0), clWeiss)
         End If
 
     End Sub
@@ -191,24 +191,24 @@ Partial Public Class frmDxfExport
         ' separator; reversing the order would turn each break into two and emit an empty text
         ' line.
         While InStr(1, cText, CrLf) > 0
-            cText = ReplaceChar(cText, CrLf, Chr(3))
+            cText = ReplaceChar(cText, CrLf, Exchg)
 
         End While
 
         While InStr(1, cText, vbCr) > 0
-            cText = ReplaceChar(cText, vbCr, Chr(3))
+            cText = ReplaceChar(cText, vbCr, Exchg)
 
         End While
 
         While InStr(1, cText, vbLf) > 0
-            cText = ReplaceChar(cText, vbLf, Chr(3))
+            cText = ReplaceChar(cText, vbLf, Exchg)
 
         End While
 
 
-        ' Each Chr(3) splits off one TEXT entity. Text with no breaks, or empty text, still writes
+        ' Each Exchg splits off one TEXT entity. Text with no breaks, or empty text, still writes
         ' exactly one entity, and a trailing break writes an empty last one.
-        Dim I As Integer = InStr(1, cText, Chr(3))
+        Dim I As Integer = InStr(1, cText, Exchg)
         Dim cText2 As String
         While I > 0
             cText2 = Mid(cText, I + 1, cText.Length)
@@ -216,12 +216,12 @@ Partial Public Class frmDxfExport
             ' Line Z sits at dGKH + Z * dTextversatz along Y only, whatever the rotation; with
             ' dGKH 100 and dTextversatz -0.5 the lines land at 100, 99.5, 99. Str always writes a
             ' period as the decimal separator, whatever the culture.
-            WrtDXFText(cText, cLayer, Str(dGKR), Str(dGKH + (Z * dTextversatz)), "4", "0", Str(dRotation), "0.4", Orientation)
+            WrtDXFText(cText, cLayer, Str(dGKR), Str(dGKH + (Z * dTextversatz)), clHellBlau, "0", Str(dRotation), "0.4", Orientation)
             Z = Z + 1
             cText = cText2
-            I = InStr(1, cText, Chr(3))
+            I = InStr(1, cText, Exchg)
         End While
-        WrtDXFText(cText, cLayer, Str(dGKR), Str(dGKH + (Z * dTextversatz)), "4", "0", Str(dRotation), "0.4", Orientation)
+        WrtDXFText(cText, cLayer, Str(dGKR), Str(dGKH + (Z * dTextversatz)), clHellBlau, "0", Str(dRotation), "0.4", Orientation)
     End Function
 
 #End Region
