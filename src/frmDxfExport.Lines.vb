@@ -1,8 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-Imports PCmdMgr
-Imports GeoMediaCommand.CommandManager
+Imports Intergraph.GeoMedia.PCmdMgr
 
 Partial Public Class frmDxfExport
 	Inherits System.Windows.Forms.Form
