@@ -183,7 +183,7 @@ Partial Public Class frmDxfExport
 
     End Sub
 
-    Private Function ExportText(ByVal cLayer As String, ByVal cText As String, ByVal dGKR As Double, ByVal dGKH As Double, ByVal dRotation As Double, ByVal Orientation As Integer, ByVal dTextversatz As Double) As Boolean
+    Private Function ExportText(ByVal cLayer As String, ByVal cText As String, ByVal dGKR As Double, ByVal dGKH As Double, ByVal dRotation As Double, ByVal Alignment As Integer, ByVal dTextversatz As Double) As Boolean
         Dim Z As Integer
 
         Z = 0
@@ -216,12 +216,12 @@ Partial Public Class frmDxfExport
             ' Line Z sits at dGKH + Z * dTextversatz along Y only, whatever the rotation; with
             ' dGKH 100 and dTextversatz -0.5 the lines land at 100, 99.5, 99. Str always writes a
             ' period as the decimal separator, whatever the culture.
-            WrtDXFText(cText, cLayer, Str(dGKR), Str(dGKH + (Z * dTextversatz)), clHellBlau, "0", Str(dRotation), "0.4", Orientation)
+            WrtDXFText(cText, cLayer, Str(dGKR), Str(dGKH + (Z * dTextversatz)), clHellBlau, "0", Str(dRotation), "0.4", Alignment)
             Z = Z + 1
             cText = cText2
             I = InStr(1, cText, Exchg)
         End While
-        WrtDXFText(cText, cLayer, Str(dGKR), Str(dGKH + (Z * dTextversatz)), clHellBlau, "0", Str(dRotation), "0.4", Orientation)
+        WrtDXFText(cText, cLayer, Str(dGKR), Str(dGKH + (Z * dTextversatz)), clHellBlau, "0", Str(dRotation), "0.4", Alignment)
     End Function
 
 #End Region
